@@ -155,7 +155,7 @@ Public Class StreetForm
                 btnNext.Enabled = True
             Else
                 MsgBox("Match not found.", MsgBoxStyle.Information, "Street Intersection")
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(m_pFeatCursor)
+                If System.Runtime.InteropServices.Marshal.IsComObject(m_pFeatCursor) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(m_pFeatCursor)
                 m_pFeatCursor = Nothing
             End If
 
@@ -172,7 +172,7 @@ Public Class StreetForm
         If Not FindNext() Then
             btnNext.Enabled = False
             MsgBox("No more features.", MsgBoxStyle.Information, "Street Intersection")
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(m_pFeatCursor)
+            If System.Runtime.InteropServices.Marshal.IsComObject(m_pFeatCursor) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(m_pFeatCursor)
             m_pFeatCursor = Nothing
         End If
 
@@ -215,7 +215,7 @@ Public Class StreetForm
                 ' second cursor stays open.
                 pFeatCursor2 = m_pFC.Search(m_pSF, True)
                 pFeat2 = pFeatCursor2.NextFeature
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(pFeatCursor2)
+                If System.Runtime.InteropServices.Marshal.IsComObject(pFeatCursor2) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pFeatCursor2)
                 pFeatCursor2 = Nothing
                 If Not pFeat2 Is Nothing Then
                     pShape2 = pFeat2.ShapeCopy

@@ -228,13 +228,13 @@ Public Class TestForm
         m_FeatureType = FeatureType.Point
         ' Capturing the mouse sends the next click, even one over the map, to TestForm_MouseDown,
         ' which starts the shape tracking.
-        Dim HRetValue As IntPtr = SetCapture(Me.Handle)
+        Me.Capture = True
         Me.Cursor = Cursors.Cross
     End Sub
     Private Sub btnAddLine_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAddLine.Click
         If (m_pScreenDisp Is Nothing) Then Return
         m_FeatureType = FeatureType.Line
-        Dim HRetValue As IntPtr = SetCapture(Me.Handle)
+        Me.Capture = True
         Me.Cursor = Cursors.Cross
     End Sub
     Private Sub btnNetworkTrace_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnNetworkTrace.Click
@@ -261,15 +261,15 @@ Public Class TestForm
         ' one feature.
         m_FeatureType = FeatureType.None
         Me.Cursor = Cursors.Default
-        iRetVal = ReleaseCapture()
+        Me.Capture = False
         ' Pending window messages are handled before the form is brought back to the foreground.
         Application.DoEvents()
-        iRetVal = SetForegroundWindow(Me.Handle)
+        Me.Activate()
     End Sub
     Private Sub TestForm_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseMove
         ' While the mouse is captured every move arrives here, so the toolbar stays in front
         ' during digitising.
-        Call SetForegroundWindow(Me.Handle)
+        Me.Activate()
     End Sub
 #End Region
 

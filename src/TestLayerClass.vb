@@ -240,7 +240,7 @@ Public Class TestLayerClass
             m_pPageLayout = pTest
         End If
         ' Must release the stream object
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(Stream)
+        If System.Runtime.InteropServices.Marshal.IsComObject(Stream) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(Stream)
     End Sub
 
     Overloads Sub Save(ByVal Stream As ESRI.ArcGIS.esriSystem.IVariantStream) Implements ESRI.ArcGIS.esriSystem.IPersistVariant.Save
@@ -248,7 +248,7 @@ Public Class TestLayerClass
         Stream.Write(m_pPageLayout) ' Write the handle to the active page layout
         ' THIS IS VERY IMPORTANT. Excluding this step will cause the data frame's name
         ' to become corrupt
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(Stream)
+        If System.Runtime.InteropServices.Marshal.IsComObject(Stream) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(Stream)
     End Sub
 #End Region
 
