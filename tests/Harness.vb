@@ -54,6 +54,36 @@ Public Class Harness
         Return ds
     End Function
 
+    ''' <summary>Changes the geodatabase file (in a prepare step, before the host reads it).</summary>
+    Public Sub EditGdb(change As Action(Of DataSet))
+        Dim ds As New DataSet
+        ds.ReadXml(GdbFile, XmlReadMode.ReadSchema)
+        change(ds)
+        ds.WriteXml(GdbFile, XmlWriteMode.WriteSchema)
+    End Sub
+
+    Public ReadOnly Property MapControl As Control
+        Get
+            Return Host.Controls.OfType(Of Panel)().First()
+        End Get
+    End Property
+
+    ''' <summary>The map control's pixel for a map point; upp gets the map units of one pixel.</summary>
+    Public Function Pixel(x As Double, y As Double, Optional ByRef upp As Double = 0) As Drawing.Point
+        Dim f As ESRI.ArcGIS.Geometry.IEnvelope = Host.ScreenDisplay.DisplayTransformation.FittedBounds
+        upp = (f.XMax - f.XMin) / MapControl.ClientSize.Width
+        Return New Drawing.Point(CInt((x - f.XMin) / upp), CInt((f.YMax - y) / upp))
+    End Function
+
+    ''' <summary>The colour that a repaint of the map gives at a map point.</summary>
+    Public Function PaintedAt(x As Double, y As Double) As Drawing.Color
+        Using b As New Drawing.Bitmap(MapControl.Width, MapControl.Height)
+            MapControl.DrawToBitmap(b, New Drawing.Rectangle(0, 0, b.Width, b.Height))
+            Dim p = Pixel(x, y)
+            Return b.GetPixel(p.X, p.Y)
+        End Using
+    End Function
+
     ''' <summary>Runs body on a new STA thread with the host started and the dialog answerer running.</summary>
     Public Shared Sub Run(body As Action(Of Harness), Optional prepare As Action(Of Harness) = Nothing)
         Dim failure As Exception = Nothing
@@ -96,6 +126,16 @@ Public Class Harness
         Loop
         Return True
     End Function
+
+    ''' <summary>Runs action once after ms, from the message loop (e.g. while the program waits in its own loop).</summary>
+    Public Shared Sub Later(ms As Integer, action As Action)
+        Dim t As New Windows.Forms.Timer With {.Interval = ms}
+        AddHandler t.Tick, Sub()
+                               t.Stop() : t.Dispose()
+                               action()
+                           End Sub
+        t.Start()
+    End Sub
 
     Public Shared Function OpenForm(Of T As Form)() As T
         Return Application.OpenForms.OfType(Of T)().LastOrDefault()

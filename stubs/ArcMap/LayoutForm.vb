@@ -11,7 +11,7 @@ Public Class LayoutForm
     Public Sub New(pPageLayout As IPageLayout)
         m_pPageLayout = pPageLayout
         Text = "Layout"
-        ClientSize = New Size(420, 540)
+        ClientSize = New Size(360, 460)
         BackColor = Color.LightGray
         DoubleBuffered = True
         ResizeRedraw = True

@@ -22,7 +22,6 @@ Public Class MainForm
     Private m_pLayer As ILayer
     Private m_pSR As ISpatialReference
     Private WithEvents m_List As New CheckedListBox
-    Private m_Layers As New List(Of ILayer)
     Private m_bFilling As Boolean
     Private m_LayoutForm As New LayoutForm(m_pPageLayout)
     Private m_pID As UID
@@ -39,11 +38,12 @@ Public Class MainForm
 
     Public Sub New()
         Text = "Map"
-        ClientSize = New Size(900, 700)
+        ClientSize = New Size(820, 620)
         Dim pMapPanel As New MapPanel With {.Dock = DockStyle.Fill}
         m_List.Dock = DockStyle.Left
         m_List.Width = 180
         m_List.CheckOnClick = True
+        m_List.DisplayMember = "Name"
         Dim pMenu As New MenuStrip
         Dim pFile As New ToolStripMenuItem("File")
         pFile.DropDownItems.Add("Save", Nothing, Sub() SaveDocument())
@@ -154,13 +154,15 @@ Public Class MainForm
     Public Sub ReopenDocument()
         If m_pID Is Nothing Then Return
         m_pLayer.Visible = False
-        'TEMP m_pMap.DeleteLayer(m_pLayer)
+        m_pMap.DeleteLayer(m_pLayer)
         m_pLayer = CreateObject(m_pID.Value)
         CType(m_pLayer, IPersistVariant).Load(m_pStream)
         m_pLayer.SpatialReference = m_pSR
         m_pMap.AddLayer(m_pLayer)
         m_pLayer.Visible = True
         RefreshList()
+        ' Drawing hands the new layer the display.
+        m_pDisplay.Invalidate(Nothing, True, esriScreenCache.esriAllScreenCaches)
     End Sub
 
     Private Sub MainForm_Load(sender As Object, e As EventArgs) Handles Me.Load
@@ -181,21 +183,21 @@ Public Class MainForm
     Private Sub RefreshList()
         m_bFilling = True
         m_List.Items.Clear()
-        m_Layers.Clear()
         Dim pEnum As IEnumLayer = m_pMap.Layers(Nothing, False)
         pEnum.Reset()
         Dim pLayer As ILayer = pEnum.Next
         Do Until pLayer Is Nothing
-            m_Layers.Add(pLayer)
-            m_List.Items.Add(pLayer.Name, pLayer.Visible)
+            ' The layer itself is the item (shown by its Name): Mono keeps one tick per equal item.
+            m_List.Items.Add(pLayer, pLayer.Visible)
             pLayer = pEnum.Next
         Loop
         m_bFilling = False
+        m_List.Invalidate() ' Mono leaves a refilled list's last tick unpainted otherwise.
     End Sub
 
     Private Sub m_List_ItemCheck(sender As Object, e As ItemCheckEventArgs) Handles m_List.ItemCheck
         If m_bFilling Then Return
-        m_Layers(e.Index).Visible = (e.NewValue = CheckState.Checked)
+        CType(m_List.Items(e.Index), ILayer).Visible = (e.NewValue = CheckState.Checked)
         m_pDisplay.Invalidate(Nothing, True, esriScreenCache.esriAllScreenCaches)
     End Sub
 

@@ -40,6 +40,7 @@ Namespace ESRI.ArcGIS.Carto
         ReadOnly Property Layers(uid As UID, recursive As Boolean) As IEnumLayer
         ReadOnly Property MapScale As Double
         Sub AddLayer(layer As ILayer)
+        Sub DeleteLayer(layer As ILayer)
     End Interface
 
     Public Interface IActiveView
@@ -166,6 +167,11 @@ Namespace ESRI.ArcGIS.Carto
 
         Public Sub AddLayer(layer As ILayer) Implements IMap.AddLayer
             m_layers.Add(layer)
+            RaiseEvent ViewChanged(Me, EventArgs.Empty)
+        End Sub
+
+        Public Sub DeleteLayer(layer As ILayer) Implements IMap.DeleteLayer
+            m_layers.Remove(layer)
             RaiseEvent ViewChanged(Me, EventArgs.Empty)
         End Sub
 

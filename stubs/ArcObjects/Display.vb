@@ -200,12 +200,27 @@ Namespace ESRI.ArcGIS.Display
         Private m_gPaint As Drawing.Graphics
         Private m_gDirect As Drawing.Graphics
         Private m_pSymbol As ISymbol
+        Friend Tracking As Boolean
 
         Public Sub New(ctl As Control, drawLayers As Action(Of IDisplay))
             Control = ctl
             m_drawLayers = drawLayers
             m_trans = New DisplayTransformation(ctl)
             AddHandler ctl.Paint, AddressOf OnPaint
+            AddHandler ctl.MouseDown, AddressOf OnMouseDown
+        End Sub
+
+        ''' <summary>
+        ''' Windows sends a click on the map to the window that holds the mouse capture (the toolbar,
+        ''' when it digitises); under Mono a toolbar button's own release drops that capture, so the
+        ''' map passes the click on to the form that still holds it.
+        ''' </summary>
+        Private Sub OnMouseDown(sender As Object, e As MouseEventArgs)
+            If Tracking Then Return
+            Dim f = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Capture AndAlso x IsNot Control.FindForm())
+            If f Is Nothing Then Return
+            Dim p = f.PointToClient(Control.PointToScreen(e.Location))
+            GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {New MouseEventArgs(e.Button, e.Clicks, p.X, p.Y, e.Delta)})
         End Sub
 
         Private Sub OnPaint(sender As Object, e As PaintEventArgs)
@@ -336,19 +351,21 @@ Namespace ESRI.ArcGIS.Display
                                             End Sub
             Dim key As KeyEventHandler = Sub(s, e) bCancel = bCancel OrElse e.KeyCode = Keys.Escape
             Dim dbl As MouseEventHandler = Sub(s, e) bDone = True
+            Dim frm = ctl.FindForm(), bPreview = frm.KeyPreview
             AddHandler ctl.MouseDown, down
             AddHandler ctl.MouseDoubleClick, dbl
-            AddHandler ctl.KeyDown, key
-            ctl.Capture = True
-            ctl.Focus()
+            AddHandler frm.KeyDown, key
+            frm.KeyPreview = True
+            sd.Tracking = True
             Do Until bDone OrElse bCancel OrElse ctl.IsDisposed
                 Application.DoEvents()
                 Threading.Thread.Sleep(10)
             Loop
+            sd.Tracking = False
+            frm.KeyPreview = bPreview
             RemoveHandler ctl.MouseDown, down
             RemoveHandler ctl.MouseDoubleClick, dbl
-            RemoveHandler ctl.KeyDown, key
-            ctl.Capture = False
+            RemoveHandler frm.KeyDown, key
             If bCancel Then Return Nothing
             ctl.Invalidate()
             Return line

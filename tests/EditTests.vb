@@ -1,0 +1,75 @@
+Imports System.Text.RegularExpressions
+Imports ESRI.ArcGIS.Geometry
+
+' J4 add point, J5 add line: TestForm's own capture and store code, read back from the geodatabase file.
+Public Class EditTests
+    Private Shared Sub Answer(h As Harness, type As String, comment As String, ok As Boolean)
+        h.EditAnswer = Sub(f)
+                           Dim ef = CType(f, TestLayer.EditForm)
+                           If type IsNot Nothing Then ef.cbType.SelectedItem = type
+                           ef.tbComment.Text = comment
+                           If ok Then ef.btnOK.PerformClick() Else ef.btnCancel.PerformClick()
+                       End Sub
+    End Sub
+
+    ''' <summary>Presses the toolbar button, puts the mouse at the first point and clicks (the toolbar holds the capture).</summary>
+    Private Shared Sub Digitise(h As Harness, button As ToolStripButton, x As Double, y As Double)
+        button.PerformClick()
+        Cursor.Position = h.MapControl.PointToScreen(h.Pixel(x, y))
+        Harness.Raise(Harness.OpenForm(Of TestLayer.TestForm)(), "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
+    End Sub
+
+    Private Shared Sub AssertStamped(h As Harness, row As DataRow, shape As Double(), comment As String)
+        Dim upp As Double
+        h.Pixel(0, 0, upp)
+        Dim v = Regex.Matches(CStr(row("SHAPE")), "-?[\d.]+").Cast(Of Match).Select(Function(m) Double.Parse(m.Value, Globalization.CultureInfo.InvariantCulture)).ToArray()
+        Assert.Equal(shape.Length, v.Length)
+        For i = 0 To v.Length - 1
+            Assert.InRange(v(i), shape(i) - upp, shape(i) + upp)
+        Next
+        Assert.Equal(2, row("type"))
+        Assert.Equal(comment, row("address"))
+        Assert.Equal(Environ("USERNAME") & ":" & Format(Now, "MMddyy"), row("placement_code"))
+        Assert.Equal("ArcReader Field App", row("data_source"))
+        Assert.InRange(CDate(row("source_date")), Now.AddMinutes(-1), Now)
+    End Sub
+
+    <Fact> Sub J4_AddPointStoresFeatureWithAttributes()
+        Harness.Run(Sub(h)
+                        Answer(h, "Valve", "12 Main St", True)
+                        Digitise(h, Harness.OpenForm(Of TestLayer.TestForm)().btnAddPoint, -86.78, 36.155)
+                        Dim t = h.ReadGdb().Tables("gps_point")
+                        Assert.Equal(1, t.Rows.Count)
+                        AssertStamped(h, t.Rows(0), {-86.78, 36.155}, "12 Main St")
+                    End Sub)
+    End Sub
+
+    <Fact> Sub J5_AddLineStoresClickedVerticesUpToDoubleClick()
+        Harness.Run(Sub(h)
+                        Dim map = h.MapControl
+                        Dim p2 = h.Pixel(-86.78, 36.158), p3 = h.Pixel(-86.775, 36.16)
+                        ' The rubber line waits in its own loop for clicks on the map: they come from timers.
+                        Harness.Later(300, Sub() Harness.Raise(map, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, p2.X, p2.Y, 0)))
+                        Harness.Later(600, Sub() Harness.Raise(map, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, p3.X, p3.Y, 0)))
+                        Harness.Later(900, Sub() Harness.Raise(map, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 2, p3.X, p3.Y, 0)))
+                        Answer(h, "Valve", "main break", True)
+                        Digitise(h, Harness.OpenForm(Of TestLayer.TestForm)().btnAddLine, -86.785, 36.152)
+                        Dim t = h.ReadGdb().Tables("gps_line")
+                        Assert.Equal(1, t.Rows.Count)
+                        AssertStamped(h, t.Rows(0), {-86.785, 36.152, -86.78, 36.158, -86.775, 36.16}, "main break")
+                    End Sub)
+    End Sub
+
+    <Fact> Sub J4_CancelOrNoTypeStoresNothing()
+        Harness.Run(Sub(h)
+                        Dim tf = Harness.OpenForm(Of TestLayer.TestForm)()
+                        Answer(h, "Valve", "x", False)
+                        Digitise(h, tf.btnAddPoint, -86.78, 36.155)
+                        Assert.Null(h.EditAnswer)
+                        Answer(h, Nothing, "y", True)
+                        Digitise(h, tf.btnAddPoint, -86.78, 36.155)
+                        Assert.Null(h.EditAnswer)
+                        Assert.Equal(0, h.ReadGdb().Tables("gps_point").Rows.Count)
+                    End Sub)
+    End Sub
+End Class
