@@ -12,11 +12,17 @@ Public Class EditTests
                        End Sub
     End Sub
 
-    ''' <summary>Presses the toolbar button, puts the mouse at the first point and clicks (the toolbar holds the capture).</summary>
-    Private Shared Sub Digitise(h As Harness, button As ToolStripButton, x As Double, y As Double)
+    ''' <summary>Presses the toolbar button and clicks the map at each point as a user does (X events; the toolbar holds the capture), a line's last point twice.</summary>
+    Private Shared Sub Digitise(h As Harness, button As ToolStripButton, ParamArray pts As Double())
         button.PerformClick()
-        Cursor.Position = h.MapControl.PointToScreen(h.Pixel(x, y))
-        Harness.Raise(Harness.OpenForm(Of TestLayer.TestForm)(), "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
+        Dim cmd = ""
+        For i = 0 To pts.Length - 1 Step 2
+            Dim p = h.MapControl.PointToScreen(h.Pixel(pts(i), pts(i + 1)))
+            cmd &= String.Format("mousemove {0} {1} click {2}1 sleep 0.4 ", p.X, p.Y, If(i > 0 And i = pts.Length - 2, "--repeat 2 --delay 80 ", ""))
+        Next
+        Process.Start("xdotool", cmd)
+        Assert.True(Harness.WaitFor(Function() h.EditAnswer Is Nothing, 8000))
+        Harness.Pump(200)
     End Sub
 
     Private Shared Sub AssertStamped(h As Harness, row As DataRow, shape As Double(), comment As String)
@@ -46,14 +52,8 @@ Public Class EditTests
 
     <Fact> Sub J5_AddLineStoresClickedVerticesUpToDoubleClick()
         Harness.Run(Sub(h)
-                        Dim map = h.MapControl
-                        Dim p2 = h.Pixel(-86.78, 36.158), p3 = h.Pixel(-86.775, 36.16)
-                        ' The rubber line waits in its own loop for clicks on the map: they come from timers.
-                        Harness.Later(300, Sub() Harness.Raise(map, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, p2.X, p2.Y, 0)))
-                        Harness.Later(600, Sub() Harness.Raise(map, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, p3.X, p3.Y, 0)))
-                        Harness.Later(900, Sub() Harness.Raise(map, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 2, p3.X, p3.Y, 0)))
                         Answer(h, "Valve", "main break", True)
-                        Digitise(h, Harness.OpenForm(Of TestLayer.TestForm)().btnAddLine, -86.785, 36.152)
+                        Digitise(h, Harness.OpenForm(Of TestLayer.TestForm)().btnAddLine, -86.785, 36.152, -86.78, 36.158, -86.775, 36.16)
                         Dim t = h.ReadGdb().Tables("gps_line")
                         Assert.Equal(1, t.Rows.Count)
                         AssertStamped(h, t.Rows(0), {-86.785, 36.152, -86.78, 36.158, -86.775, 36.16}, "main break")
@@ -65,10 +65,8 @@ Public Class EditTests
                         Dim tf = Harness.OpenForm(Of TestLayer.TestForm)()
                         Answer(h, "Valve", "x", False)
                         Digitise(h, tf.btnAddPoint, -86.78, 36.155)
-                        Assert.Null(h.EditAnswer)
                         Answer(h, Nothing, "y", True)
                         Digitise(h, tf.btnAddPoint, -86.78, 36.155)
-                        Assert.Null(h.EditAnswer)
                         Assert.Equal(0, h.ReadGdb().Tables("gps_point").Rows.Count)
                     End Sub)
     End Sub

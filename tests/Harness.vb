@@ -127,16 +127,6 @@ Public Class Harness
         Return True
     End Function
 
-    ''' <summary>Runs action once after ms, from the message loop (e.g. while the program waits in its own loop).</summary>
-    Public Shared Sub Later(ms As Integer, action As Action)
-        Dim t As New Windows.Forms.Timer With {.Interval = ms}
-        AddHandler t.Tick, Sub()
-                               t.Stop() : t.Dispose()
-                               action()
-                           End Sub
-        t.Start()
-    End Sub
-
     Public Shared Function OpenForm(Of T As Form)() As T
         Return Application.OpenForms.OfType(Of T)().LastOrDefault()
     End Function
@@ -153,11 +143,6 @@ Public Class Harness
                 answer(f)
             End If
         Next
-    End Sub
-
-    ''' <summary>Calls a control's protected event raiser, as a user's action would.</summary>
-    Public Shared Sub Raise(target As Control, method As String, args As EventArgs)
-        target.GetType().GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {args.GetType()}, Nothing).Invoke(target, {args})
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

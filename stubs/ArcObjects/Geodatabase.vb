@@ -48,12 +48,10 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Interface
 
     Public Interface IField
-        ReadOnly Property Name As String
         ReadOnly Property Domain As IDomain
     End Interface
 
     Public Interface IFields
-        ReadOnly Property FieldCount As Integer
         ReadOnly Property Field(index As Integer) As IField
         Function FindField(Name As String) As Integer
     End Interface
@@ -154,7 +152,7 @@ Namespace ESRI.ArcGIS.Geodatabase
                 p.SpatialReference = s_SR
                 pts.Add(p)
             Next
-            Dim g As IGeometry
+            Dim g As PointList
             Select Case t.Substring(0, i).Trim().ToUpperInvariant()
                 Case "POINT" : Return pts(0)
                 Case "POLYGON"
@@ -163,7 +161,7 @@ Namespace ESRI.ArcGIS.Geodatabase
                 Case Else : g = New Polyline
             End Select
             For Each p As IPoint In pts
-                CType(g, IPointCollection).AddPoint(p)
+                g.AddPoint(p)
             Next
             g.SpatialReference = s_SR
             Return g
@@ -173,14 +171,10 @@ Namespace ESRI.ArcGIS.Geodatabase
         Function Format(g As IGeometry) As Object
             If g Is Nothing Then Return DBNull.Value
             If TypeOf g Is IPoint Then Return "POINT (" & XY(g) & ")"
-            Dim pc As IPointCollection = g, pts As New List(Of String)
-            For i As Integer = 0 To pc.PointCount - 1
-                pts.Add(XY(pc.Point(i)))
-            Next
+            Dim pts = CType(g, GeometryBase).Vertices().Select(Function(p) XY(p)).ToList()
             If pts.Count = 0 Then Return DBNull.Value
             Select Case g.GeometryType
                 Case esriGeometryType.esriGeometryPolygon
-                    If pts(0) <> pts(pts.Count - 1) Then pts.Add(pts(0))
                     Return "POLYGON ((" & String.Join(", ", pts) & "))"
             End Select
             Return "LINESTRING (" & String.Join(", ", pts) & ")"
@@ -258,12 +252,6 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
-        Public ReadOnly Property FieldCount As Integer Implements IFields.FieldCount
-            Get
-                Return Table.Columns.Count
-            End Get
-        End Property
-
         Public ReadOnly Property Field(index As Integer) As IField Implements IFields.Field
             Get
                 Return New GdbField(Table.Columns(index))
@@ -279,7 +267,7 @@ Namespace ESRI.ArcGIS.Geodatabase
             Dim r As IEnumerable(Of DataRow) = Table.Select(If(filter?.WhereClause, ""), "OBJECTID")
             Dim sf As ISpatialFilter = TryCast(filter, ISpatialFilter)
             If sf IsNot Nothing AndAlso sf.Geometry IsNot Nothing Then
-                r = r.Where(Function(d) Not IsDBNull(d("SHAPE")) AndAlso Not CType(Wkt.Parse(d("SHAPE")), IRelationalOperator).Disjoint(sf.Geometry))
+                r = r.Where(Function(d) Not IsDBNull(d("SHAPE")) AndAlso Not CType(Wkt.Parse(d("SHAPE")), GeometryBase).Disjoint(sf.Geometry))
             End If
             Return r.ToList()
         End Function
@@ -323,12 +311,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         Sub New(c As DataColumn)
             m_Col = c
         End Sub
-
-        Public ReadOnly Property Name As String Implements IField.Name
-            Get
-                Return m_Col.ColumnName
-            End Get
-        End Property
 
         Public ReadOnly Property Domain As IDomain Implements IField.Domain
             Get
@@ -465,8 +447,8 @@ Namespace ESRI.ArcGIS.Geodatabase
             Dim pts As List(Of IPoint) = m_J.Select(Function(j) CType(j.Shape, IPoint)).ToList()
             Dim at = Function(p As IPoint) pts.FindIndex(Function(q) Math.Abs(q.X - p.X) < 0.000001 AndAlso Math.Abs(q.Y - p.Y) < 0.000001) + 1
             For Each e As GdbRow In m_E
-                Dim pc As IPointCollection = e.Shape
-                Ends.Add({at(pc.Point(0)), at(pc.Point(pc.PointCount - 1))})
+                Dim v = CType(e.Shape, GeometryBase).Vertices()
+                Ends.Add({at(v(0)), at(v(v.Count - 1))})
             Next
         End Sub
 

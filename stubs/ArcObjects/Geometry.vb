@@ -19,7 +19,6 @@ Namespace ESRI.ArcGIS.Geometry
     End Enum
 
     Public Interface ISpatialReference
-        ReadOnly Property Name As String
     End Interface
 
     Public Interface IGeographicCoordinateSystem
@@ -55,20 +54,12 @@ Namespace ESRI.ArcGIS.Geometry
         Sub CenterAt(p As IPoint)
     End Interface
 
-    ''' <summary>The vertices of a multipoint, polyline or polygon (a polygon's ring is closed on drawing).</summary>
-    Public Interface IPointCollection
-        ReadOnly Property PointCount As Integer
-        ReadOnly Property Point(index As Integer) As IPoint
-        Sub AddPoint(p As IPoint)
-    End Interface
-
     Public Interface ITopologicalOperator
         Function Intersect(other As IGeometry, resultDimension As esriGeometryDimension) As IGeometry
     End Interface
 
     Public Interface IRelationalOperator
         Function Contains(other As IGeometry) As Boolean
-        Function Disjoint(other As IGeometry) As Boolean
     End Interface
 
 End Namespace
@@ -77,7 +68,6 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Class GeographicCoordinateSystem
         Implements IGeographicCoordinateSystem
-        Public ReadOnly Property Name As String = "GCS_WGS_1984" Implements ISpatialReference.Name
     End Class
 
     Public Class SpatialReferenceEnvironment
@@ -118,11 +108,8 @@ Namespace ESRI.ArcGIS.Geometry
             End Get
         End Property
 
-        ''' <summary>The data and the map share WGS84, so a geometry in it stays put.</summary>
+        ''' <summary>WGS84 is the only spatial reference here, so a geometry stays put.</summary>
         Public Sub Project(newReferenceSystem As ISpatialReference) Implements IGeometry.Project
-            If SpatialReference IsNot Nothing AndAlso newReferenceSystem IsNot Nothing AndAlso SpatialReference.Name <> newReferenceSystem.Name Then
-                Throw New NotSupportedException("No projection between " & SpatialReference.Name & " and " & newReferenceSystem.Name)
-            End If
             SpatialReference = newReferenceSystem
         End Sub
 
@@ -130,7 +117,7 @@ Namespace ESRI.ArcGIS.Geometry
             Return CType(other, GeometryBase).Vertices().All(Function(p) Encloses(p) OrElse Segments().Any(Function(s) Relate.Cross(s(0), s(1), p, p) IsNot Nothing))
         End Function
 
-        Public Function Disjoint(other As IGeometry) As Boolean Implements IRelationalOperator.Disjoint
+        Friend Function Disjoint(other As IGeometry) As Boolean
             Return Relate.Crossings(Me, CType(other, GeometryBase)).Count = 0 AndAlso
                 Not CType(other, GeometryBase).Vertices().Any(Function(p) Encloses(p)) AndAlso
                 Not Vertices().Any(Function(p) CType(other, GeometryBase).Encloses(p))
@@ -230,22 +217,10 @@ Namespace ESRI.ArcGIS.Geometry
     ''' <summary>A geometry made of a list of vertices.</summary>
     Public MustInherit Class PointList
         Inherits GeometryBase
-        Implements IPointCollection, ITopologicalOperator
+        Implements ITopologicalOperator
         Friend ReadOnly Pts As New List(Of Point)
 
-        Public ReadOnly Property PointCount As Integer Implements IPointCollection.PointCount
-            Get
-                Return Pts.Count
-            End Get
-        End Property
-
-        Public ReadOnly Property Point(index As Integer) As IPoint Implements IPointCollection.Point
-            Get
-                Return Pts(index)
-            End Get
-        End Property
-
-        Public Sub AddPoint(p As IPoint) Implements IPointCollection.AddPoint
+        Friend Sub AddPoint(p As IPoint)
             Pts.Add(New Point(p.X, p.Y))
         End Sub
 

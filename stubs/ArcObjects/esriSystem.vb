@@ -8,7 +8,6 @@ Namespace ESRI.ArcGIS.esriSystem
 
     Public Enum esriUnits
         esriInches = 1
-        esriCentimeters = 8
     End Enum
 
     Public Interface ITrackCancel
