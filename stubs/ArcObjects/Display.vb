@@ -366,9 +366,8 @@ Namespace ESRI.ArcGIS.Display
             RemoveHandler ctl.MouseDown, down
             RemoveHandler ctl.MouseDoubleClick, dbl
             RemoveHandler frm.KeyDown, key
-            If bCancel Then Return Nothing
             ctl.Invalidate()
-            Return line
+            Return If(bCancel, Nothing, line)
         End Function
     End Class
 
