@@ -216,6 +216,8 @@ Public Class TestForm
         btnAddLine.Enabled = bEnable
         btnNetworkTrace.Enabled = bEnable
         btnLayout.Enabled = bEnable
+        ' Under Mono a form without a control box loses a title bar's height from its client area and opens as a sliver; now that the window exists, fit it to the tool strip again, as designed.
+        Me.ClientSize = ToolStrip1.Size
     End Sub
     Private Sub btnGPS_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGPS.Click
         Call ActivateGPSForm()

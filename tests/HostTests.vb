@@ -14,6 +14,7 @@ Public Class HostTests
                         Dim buttons = tf.ToolStrip1.Items.OfType(Of ToolStripButton)().ToList()
                         Assert.Equal(6, buttons.Count)
                         Assert.True(buttons.All(Function(b) b.Enabled))
+                        Assert.True(tf.ClientSize.Height >= tf.ToolStrip1.Height)
                         Assert.Equal({"Parcel", "street_centerline_segment", "distribution_line", "station", "service_point", "gps_point", "gps_line", "Test"}, Names(h.Host.LayerList))
                         Assert.True(h.Host.LayerList.GetItemChecked(7))
                     End Sub)
