@@ -136,12 +136,6 @@ Public Class MainForm
         End Get
     End Property
 
-    Public ReadOnly Property LayoutWindow As Form
-        Get
-            Return m_LayoutForm
-        End Get
-    End Property
-
     ''' <summary>What the host does when it saves the document: the layer writes itself to a stream.</summary>
     Public Sub SaveDocument()
         Dim pPersist As IPersistVariant = m_pLayer
