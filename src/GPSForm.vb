@@ -287,6 +287,10 @@ Public Class GPSForm
 
         dLon = pPositionInfo.longitude
         dLat = pPositionInfo.latitude
+        ' Status 0 is a valid fix, 1 a navigation receiver warning.
+        bValid = (pPositionInfo.status = 0)
+        sPDOP = String.Format("{0:F1}", pDopInfo.PDOP)
+        sSatCount = CStr(lCount)
 
         ' For example 9 h, 5 min, 3 s gives "09:05:03", followed by "; Valid" or "; Warning".
         sStatus = String.Format("{0:D2}:{1:D2}:{2:D2}", CInt(pPositionInfo.hours), CInt(pPositionInfo.minutes), CInt(pPositionInfo.seconds))

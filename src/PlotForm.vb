@@ -184,8 +184,8 @@ NextElement:
                 pDestElement = pDestMapFrame2
                 pDestElement.Geometry = pSourceElement.Geometry
             Else
-                If TypeOf pSourceElement Is IMapSurround Then
-                    pSourceMapSurround = pSourceElement
+                If TypeOf pSourceElement Is IMapSurroundFrame Then
+                    pSourceMapSurround = CType(pSourceElement, IMapSurroundFrame).MapSurround
                     ' Surrounds are bound to this layout's map so they follow it rather than the
                     ' template's map.
                     pSourceMapSurround.Map = m_pMap

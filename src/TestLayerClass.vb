@@ -84,9 +84,9 @@ Public Class TestLayerClass
     End Property
 
     Public Sub Draw(ByVal DrawPhase As ESRI.ArcGIS.esriSystem.esriDrawPhase, ByVal Display As ESRI.ArcGIS.Display.IDisplay, ByVal TrackCancel As ESRI.ArcGIS.esriSystem.ITrackCancel) Implements ESRI.ArcGIS.Carto.ILayer.Draw
-        ' Compared by reference, so the form is handed the display only when a different display
-        ' object arrives.
-        If Display Is m_pDisplay = False Then
+        ' Compared by reference, so the form is handed the display only when a different screen
+        ' display object arrives; a printer or export display is not kept.
+        If TypeOf Display Is IScreenDisplay AndAlso Display Is m_pDisplay = False Then
             m_pDisplay = Display
             If Not m_TestForm Is Nothing Then
                 m_TestForm.SetScreenDisplay(Display)

@@ -29,11 +29,15 @@ Public Class GpsTests
                         Assert.True(Harness.WaitFor(Function() g.lblLon.Text <> "-000.000000", 5000))
                         Assert.Equal("-86.786000", g.lblLon.Text)
                         Assert.Equal("36.155500", g.lblLat.Text)
-                        Assert.Matches("^\d\d:\d\d:\d\d; Warning$", g.lblStatus.Text)
+                        Assert.Matches("^\d\d:\d\d:\d\d; Valid$", g.lblStatus.Text)
+                        Assert.Equal({"1.4", "8"}, {g.lblPDOP.Text, g.lblSatCount.Text})
                         Assert.Equal(red, ScreenAt(h, -86.786, 36.1555))
+                        ' The second position is a receiver warning.
+                        Assert.True(Harness.WaitFor(Function() g.lblLon.Text = "-86.781000", 5000))
+                        Assert.Matches("^\d\d:\d\d:\d\d; Warning$", g.lblStatus.Text)
                         g.btnStop.PerformClick()
                         Harness.Pump(200)
-                        Assert.Equal({"0", "0", "N/A"}, {g.lblLon.Text, g.lblLat.Text, g.lblStatus.Text})
+                        Assert.Equal({"0", "0", "N/A", "N/A", "N/A"}, {g.lblLon.Text, g.lblLat.Text, g.lblStatus.Text, g.lblPDOP.Text, g.lblSatCount.Text})
                         Assert.NotEqual(red, ScreenAt(h, -86.786, 36.1555))
                     End Sub)
     End Sub

@@ -46,9 +46,9 @@ Public Class LayoutTests
                         Assert.Equal({17.0, 11.0}, {w, ht})
                         Assert.Equal({"task_name=Park survey", "task_number=T-17", "sequential_file_number=0042", "current_scale=1:" & CInt(h.Host.Map.MapScale)}, Texts(h))
                         Assert.Same(h.Host.Map, Elements(h).OfType(Of IMapFrame).Single().Map)
-                        Dim bar = Elements(h).OfType(Of IMapSurround).Single()
+                        Dim bar = Elements(h).OfType(Of IMapSurroundFrame).Single()
                         Assert.Equal("Scale Bar", CType(bar, IElementProperties).Name)
-                        Assert.Same(h.Host.Map, bar.Map)
+                        Assert.Same(h.Host.Map, bar.MapSurround.Map)
                         Assert.Equal("Parcel", h.Host.LayerList.GetItemText(h.Host.LayerList.Items(0)))
                     End Sub)
     End Sub

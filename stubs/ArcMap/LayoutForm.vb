@@ -39,7 +39,7 @@ Public Class LayoutForm
                     g.DrawString(sText, pFont, Brushes.Black, r.X + r.Width / 2 - sz.Width / 2, r.Y + r.Height / 2 - sz.Height / 2)
                 Else
                     g.DrawRectangle(Pens.DarkBlue, r.X, r.Y, r.Width, r.Height)
-                    If TypeOf pElement Is IMapSurround Then g.DrawString(CType(pElement, IElementProperties).Name, pFont, Brushes.DarkBlue, r.X, r.Y)
+                    If TypeOf pElement Is IMapSurroundFrame Then g.DrawString(CType(pElement, IElementProperties).Name, pFont, Brushes.DarkBlue, r.X, r.Y)
                 End If
                 pElement = pGC.Next
             Loop

@@ -81,6 +81,10 @@ Namespace ESRI.ArcGIS.Carto
         Property Map As IMap
     End Interface
 
+    Public Interface IMapSurroundFrame
+        ReadOnly Property MapSurround As IMapSurround
+    End Interface
+
     Public Interface IGraphicsContainer
         Sub Reset()
         Function [Next]() As IElement
@@ -93,7 +97,9 @@ Namespace ESRI.ArcGIS.Carto
         ReadOnly Property PageLayout As IPageLayout
     End Interface
 
+    ''' <summary>status: 0 a valid fix, 1 a navigation receiver warning.</summary>
     Public Structure esriGpsPositionInfo
+        Public status As Short
         Public latitude As Double
         Public longitude As Double
         Public hours As Short
@@ -288,11 +294,17 @@ Namespace ESRI.ArcGIS.Carto
         Public Property Border As Object Implements IMapFrame.Border
     End Class
 
-    ''' <summary>A map surround on the page, such as a scale bar, bound to a map.</summary>
-    Public Class MapSurroundElement
-        Inherits Element
+    ''' <summary>A map surround, such as a scale bar, bound to a map.</summary>
+    Public Class MapSurround
         Implements IMapSurround
         Public Property Map As IMap Implements IMapSurround.Map
+    End Class
+
+    ''' <summary>The element on the page that holds a map surround.</summary>
+    Public Class MapSurroundFrame
+        Inherits Element
+        Implements IMapSurroundFrame
+        Public Property MapSurround As IMapSurround Implements IMapSurroundFrame.MapSurround
     End Class
 
     ''' <summary>The page, its elements in drawing order, and a ViewChanged event for the host's layout window.</summary>
@@ -351,7 +363,7 @@ Namespace ESRI.ArcGIS.Carto
                     Case "MapFrame"
                         el = New MapFrame(map) With {.Background = x.@background, .Border = x.@border}
                     Case "MapSurround"
-                        el = New MapSurroundElement With {.Map = map}
+                        el = New MapSurroundFrame With {.MapSurround = New MapSurround With {.Map = map}}
                     Case Else
                         el = New TextElement With {.Text = x.@text}
                 End Select
@@ -376,8 +388,9 @@ Namespace ESRI.ArcGIS.Carto
 
     ''' <summary>
     ''' Replays the points of its feature layer in OID order on a WinForms timer, TimeIncrement
-    ''' seconds apart, over and over; the clock starts at the time of Start and, with FixedTime,
-    ''' advances by TimeIncrement at each position.
+    ''' seconds apart, over and over, with their satellites, status and pdop fields where the class
+    ''' has them; the clock starts at the time of Start and, with FixedTime, advances by
+    ''' TimeIncrement at each position.
     ''' </summary>
     Public Class RealTimeFeedSimulator
         Implements IRealTimeFeedSimulator
@@ -389,6 +402,7 @@ Namespace ESRI.ArcGIS.Carto
         Public ReadOnly Property CurrentDopInfo As esriGpsDOPInfo Implements IRealTimeFeed.CurrentDopInfo
         Private WithEvents m_timer As New Timer
         Private ReadOnly m_track As New List(Of esriGpsPositionInfo)
+        Private ReadOnly m_dops As New List(Of esriGpsDOPInfo)
         Private m_iNext As Integer
         Private m_clock As TimeSpan
 
@@ -400,14 +414,16 @@ Namespace ESRI.ArcGIS.Carto
 
         Public Sub Start() Implements IRealTimeFeed.Start
             m_track.Clear()
+            m_dops.Clear()
             Dim pClass = FeatureLayer.FeatureClass
-            Dim iSat = pClass.FindField("satellites")
+            Dim iSat = pClass.FindField("satellites"), iStatus = pClass.FindField("status"), iPdop = pClass.FindField("pdop")
             Dim pCursor = pClass.Search(Nothing, False)
             Dim pFeature = pCursor.NextFeature
             Do Until pFeature Is Nothing
                 Dim p As IPoint = pFeature.Shape
                 m_track.Add(New esriGpsPositionInfo With {.longitude = p.X, .latitude = p.Y,
-                    .satellitesInUse = If(iSat < 0 OrElse IsDBNull(pFeature.Value(iSat)), 0, CShort(pFeature.Value(iSat)))})
+                    .satellitesInUse = CShort(FieldValue(pFeature, iSat)), .status = CShort(FieldValue(pFeature, iStatus))})
+                m_dops.Add(New esriGpsDOPInfo With {.PDOP = FieldValue(pFeature, iPdop)})
                 pFeature = pCursor.NextFeature
             Loop
             If m_track.Count = 0 Then Throw New InvalidOperationException("The feed's layer holds no positions.")
@@ -417,6 +433,11 @@ Namespace ESRI.ArcGIS.Carto
             m_timer.Start()
         End Sub
 
+        ''' <summary>A field's value, 0 where the class lacks the field or the value is null.</summary>
+        Private Shared Function FieldValue(pFeature As IFeature, i As Integer) As Double
+            Return If(i < 0 OrElse IsDBNull(pFeature.Value(i)), 0, CDbl(pFeature.Value(i)))
+        End Function
+
         Public Sub [Stop]() Implements IRealTimeFeed.Stop
             m_timer.Stop()
         End Sub
@@ -424,6 +445,7 @@ Namespace ESRI.ArcGIS.Carto
         Private Sub m_timer_Tick(sender As Object, e As EventArgs) Handles m_timer.Tick
             m_clock = If(FixedTime, m_clock.Add(TimeSpan.FromSeconds(TimeIncrement)), Now.TimeOfDay)
             Dim pos = m_track(m_iNext)
+            _CurrentDopInfo = m_dops(m_iNext)
             m_iNext = (m_iNext + 1) Mod m_track.Count
             pos.hours = CShort(m_clock.Hours)
             pos.minutes = CShort(m_clock.Minutes)
