@@ -354,6 +354,10 @@ Public Class GPSForm
                 pEnv.CenterAt(m_pMapPoint)
                 pDT.VisibleBounds = pEnv
                 m_pSD.Invalidate(Nothing, True, esriScreenCache.esriAllScreenCaches)
+            ElseIf Not m_pPrevPoint Is Nothing Then
+                ' Without panning the earlier dot is erased, as it no longer shows the position.
+                UndrawPoint(m_pPrevPoint)
+                m_pPrevPoint = Nothing
             End If
             ' An off-screen point is not drawn; without panning it only appears once it falls
             ' inside the view.

@@ -193,6 +193,7 @@ NextElement:
                 pDestGraphicsContainer.AddElement(pSourceElement, 0)
             End If
         Loop
+        pMapDocument.Close()
 
     End Sub
 End Class

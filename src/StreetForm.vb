@@ -46,8 +46,9 @@ Public Class StreetForm
 
     Private Sub btnSubmit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSubmit.Click
 
-        ' The previous search state is dropped, and Next stays disabled until a new match is
+        ' The previous search's cursor is released, and Next stays disabled until a new match is
         ' found.
+        If Not m_pFeatCursor Is Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(m_pFeatCursor) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(m_pFeatCursor)
         m_pFeatCursor = Nothing
         btnNext.Enabled = False
 

@@ -537,12 +537,14 @@ Public Class TestForm
 
         'show the form
         If dlgResult <> Windows.Forms.DialogResult.OK Then
+            pEditForm.Dispose()
             Return False
         End If
 
         'next line must be executed after the form has been closed 
         strValue = pEditForm.GetTypeValue()
         m_sComment = pEditForm.GetCommentValue()
+        pEditForm.Dispose()
 
         For intIndex = 0 To intTypeCount - 1
             'If the type value is what they've selected,...
@@ -618,6 +620,7 @@ Public Class TestForm
 
         iStationFCID = pStationNFC.FeatureClassID
         iStationOID = pFeat.OID
+        If System.Runtime.InteropServices.Marshal.IsComObject(pFeatCursor) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pFeatCursor)
         iSPFCID = pServicePtNFC.FeatureClassID
 
         vNULL = Nothing
@@ -725,6 +728,7 @@ Public Class TestForm
                 strPremises = CStr(strPremises & vbCrLf & vValue)
             End If
         Loop
+        If System.Runtime.InteropServices.Marshal.IsComObject(pPCursor) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pPCursor)
 
         If strPremises = "" Then
             MsgBox("No premises found.")

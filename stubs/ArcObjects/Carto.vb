@@ -95,6 +95,7 @@ Namespace ESRI.ArcGIS.Carto
     Public Interface IMapDocument
         Sub Open(sDocument As String, sPassword As String)
         ReadOnly Property PageLayout As IPageLayout
+        Sub Close()
     End Interface
 
     ''' <summary>status: 0 a valid fix, 1 a navigation receiver warning.</summary>
@@ -377,6 +378,10 @@ Namespace ESRI.ArcGIS.Carto
                 layout.AddElement(el, 0)
             Next
             _PageLayout = layout
+        End Sub
+
+        Public Sub Close() Implements IMapDocument.Close
+            _PageLayout = Nothing
         End Sub
     End Class
 
