@@ -29,10 +29,6 @@ Public Class TestForm
         ByVal hWnd As IntPtr, ByVal Msg As UInt32, _
         ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Boolean
 
-    Private Declare Function SetCapture Lib "user32" (ByVal hWnd As IntPtr) As IntPtr
-    Private Declare Function ReleaseCapture Lib "user32" () As Integer
-    Private Declare Function SetForegroundWindow Lib "user32" (ByVal hWnd As IntPtr) As Integer
-
     ' The WM_USER constant value declaration (reported as 0x400)
     Private Const WM_USER As Int32 = &H400
 
@@ -251,7 +247,6 @@ Public Class TestForm
     ''' place.
     ''' </summary>
     Private Sub TestForm_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown
-        Dim iRetVal As Integer
         If m_FeatureType = FeatureType.None Then Return
         If m_pScreenDisp Is Nothing Then Return
         If e.Button <> Windows.Forms.MouseButtons.Left Then Return
