@@ -45,7 +45,7 @@ Public Class PlotForm
                 Exit Do
             End If
             If Not TypeOf pElement Is ITextElement Then
-                GoTo NextElement
+                Continue Do
             End If
             pTextElement = pElement
             pElementProperties = pTextElement
@@ -64,7 +64,6 @@ Public Class PlotForm
                     ' CInt rounds the scale, so 24000.6 gives "1:24001".
                     pTextElement.Text = "1:" & CInt(m_pMap.MapScale)
             End Select
-NextElement:
         Loop
 
         If bTemplate = False Then
@@ -138,14 +137,14 @@ NextElement:
         ' Delete everything except map frame
         pDestGraphicsContainer = m_pLayout
         pDestGraphicsContainer.Reset()
-        Dim pDestMapFrame2 As IMapFrame = Nothing
+        Dim pDestMapFrame As IMapFrame = Nothing
         Do
             pDestElement = pDestGraphicsContainer.Next
             If pDestElement Is Nothing Then
                 Exit Do
             End If
             If TypeOf pDestElement Is IMapFrame Then
-                pDestMapFrame2 = pDestElement
+                pDestMapFrame = pDestElement
             Else
                 pDestGraphicsContainer.DeleteElement(pDestElement)
                 ' Reset restarts the walk after each deletion, so the loop ends only once a full
@@ -159,10 +158,8 @@ NextElement:
         pDestPage = m_pLayout.Page
         pDestPage.Units = pSourcePage.Units
         pDestPage.Orientation = pSourcePage.Orientation
-        ' The same two variables go straight into PutCustomSize in the same order, so the
-        ' template's size carries over whatever their names suggest.
-        pSourcePage.QuerySize(dHeight, dWidth)
-        pDestPage.PutCustomSize(dHeight, dWidth)
+        pSourcePage.QuerySize(dWidth, dHeight)
+        pDestPage.PutCustomSize(dWidth, dHeight)
 
         ' Can't just copy map frame because the map will be locked until
         ' the layout is opened again by ArcMap
@@ -177,11 +174,11 @@ NextElement:
             End If
             If TypeOf pSourceElement Is IMapFrame Then
                 pSourceMapFrame = pSourceElement
-                ' This needs the layout to hold a map frame; if it has none, pDestMapFrame2 stays
+                ' This needs the layout to hold a map frame; if it has none, pDestMapFrame stays
                 ' Nothing here.
-                pDestMapFrame2.Background = pSourceMapFrame.Background
-                pDestMapFrame2.Border = pSourceMapFrame.Border
-                pDestElement = pDestMapFrame2
+                pDestMapFrame.Background = pSourceMapFrame.Background
+                pDestMapFrame.Border = pSourceMapFrame.Border
+                pDestElement = pDestMapFrame
                 pDestElement.Geometry = pSourceElement.Geometry
             Else
                 If TypeOf pSourceElement Is IMapSurroundFrame Then
