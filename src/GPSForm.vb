@@ -1,6 +1,5 @@
 Imports System.IO.Ports
 Imports System.Runtime.InteropServices
-Imports System.ApplicationException
 
 Imports ESRI.ArcGIS.Geometry
 Imports ESRI.ArcGIS.Carto
@@ -254,7 +253,6 @@ Public Class GPSForm
         Dim sStatus As String
         Dim sPDOP As String
         Dim sSatCount As String
-        Dim lSatellites As Integer
         Dim lCount As Integer
 
         ' Seeded from the current labels so a failed read leaves the previous values in place.
@@ -278,7 +276,6 @@ Public Class GPSForm
 
             lCount = pRealTimeFeed.CurrentSatelliteCount
             pPositionInfo = pRealTimeFeed.CurrentPosition
-            lSatellites = pPositionInfo.satellitesInUse
         Catch ex As Exception
             sStatus = "Could not read data."
             pPropSet.SetProperty("Status", sStatus)
@@ -318,7 +315,6 @@ Public Class GPSForm
         Dim pspRef As ISpatialReferenceFactory
         Dim pFont As IFontDisp
         Dim pRgbColor As IRgbColor
-        Dim pMarkerSymbol As ICharacterMarkerSymbol
 
         If m_pWGS84 Is Nothing Then
             pspRef = New SpatialReferenceEnvironment
@@ -376,16 +372,14 @@ Public Class GPSForm
             pRgbColor.Blue = 0
 
             m_pMapSymbol = New CharacterMarkerSymbol
-            pMarkerSymbol = m_pMapSymbol
-            pMarkerSymbol.Angle = 0
+            m_pMapSymbol.Angle = 0
             ' Character 46 of the marker font, drawn in red at m_dPtSize.
-            pMarkerSymbol.CharacterIndex = 46
-            pMarkerSymbol.Color = pRgbColor
-            pMarkerSymbol.Font = pFont
-            pMarkerSymbol.Size = m_dPtSize
-            pMarkerSymbol.XOffset = 0
-            pMarkerSymbol.YOffset = 0
-            pMarkerSymbol = Nothing
+            m_pMapSymbol.CharacterIndex = 46
+            m_pMapSymbol.Color = pRgbColor
+            m_pMapSymbol.Font = pFont
+            m_pMapSymbol.Size = m_dPtSize
+            m_pMapSymbol.XOffset = 0
+            m_pMapSymbol.YOffset = 0
         End If
 
         If Not m_pPrevPoint Is Nothing Then
@@ -475,16 +469,11 @@ Public Class GPSForm
     End Sub
 
     Private Sub DrawPoint(ByVal pPoint As IPoint)
-        Dim pSD As IScreenDisplay
-
-        pSD = m_pSD
         ' Drawn straight to the window with no screen cache, so any map redraw wipes the dot.
-        pSD.StartDrawing(0, esriScreenCache.esriNoScreenCache)
-        pSD.SetSymbol(CType(m_pMapSymbol, ISymbol))
-        pSD.DrawPoint(CType(pPoint, IGeometry))
-        pSD.FinishDrawing()
-
-        pSD = Nothing
+        m_pSD.StartDrawing(0, esriScreenCache.esriNoScreenCache)
+        m_pSD.SetSymbol(m_pMapSymbol)
+        m_pSD.DrawPoint(pPoint)
+        m_pSD.FinishDrawing()
 
     End Sub
 
