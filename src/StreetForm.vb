@@ -90,12 +90,10 @@ Public Class StreetForm
                 bWildcardStreet2 = False
             End If
 
-            ReDim sFields(3)
             sFields = New String(3) {"PREFIX_DIRECTIONAL", "STREET_NAME", "STREET_TYPE", "STREET_DIRECTION_SUFFIX"}
             ReDim sValues(1)
             sValues(0) = New String(3) {sPrefix1, sName1, sType1, sSuffix1}
             sValues(1) = New String(3) {sPrefix2, sName2, sType2, sSuffix2}
-            ReDim bWildcard(1)
             bWildcard = New Boolean(1) {bWildcardStreet1, bWildcardStreet2}
             sValue = New String(1) {"", ""}
 
