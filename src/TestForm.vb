@@ -95,8 +95,7 @@ Public Class TestForm
     ''' </summary>
     Public Sub StartUp()
         Dim strText As String = "Test Application"
-        Dim AppHWnd As New IntPtr
-        AppHWnd = IntPtr.Zero
+        Dim AppHWnd As IntPtr = IntPtr.Zero
         Try
             AppHWnd = FindWindow(vbNullString, strText)
         Catch f As System.Exception
@@ -349,7 +348,7 @@ Public Class TestForm
 
 #End Region
 
-#Region "Mouse Maniulation"
+#Region "Mouse Manipulation"
 
     ''' <summary>
     ''' Track a new point or line which the user digitizes on the map.
@@ -485,7 +484,7 @@ Public Class TestForm
         System.GC.Collect()
 
         'refresh the display
-        m_pScreenDisp.Invalidate(Nothing, True, CShort(esriScreenCache.esriAllScreenCaches))
+        m_pScreenDisp.Invalidate(Nothing, True, esriScreenCache.esriAllScreenCaches)
     End Sub
 
     ''' <summary>
@@ -561,14 +560,13 @@ Public Class TestForm
     ''' </summary>
     Private Sub GetPremises()
         Dim bBackwards As Boolean
-        Dim hDCFromJunctions As New Hashtable
-        Dim iCount, iEID, iToEID, iFromEID As Integer
-        Dim iLayerToGet, iToJunction, iToSubID, iSourceEID As Integer
+        Dim hVisitedEdges As New Hashtable
+        Dim iCount, iEdge, iToOID, iEdgeEID As Integer
+        Dim iToFCID, iToJunction, iToSubID, iSourceEID As Integer
         Dim iStationFCID, iSPFCID, iPremNumIndex As Integer
         Dim iStationOID As Integer
         Dim strFilter, strPremises As String
         Dim vValue, vNULL As Object
-        Dim bCont As Boolean
         Dim lEdgeList, lJunctionList As ILongArray
         Dim pPCursor As ICursor
         Dim pFeatCursor As IFeatureCursor
@@ -645,29 +643,29 @@ Public Class TestForm
             'Find edges adjacent to the current junction
             pFStar.FindAdjacent(0, iSourceEID, iCount)
 
-            For iEID = 0 To iCount - 1
-                pFStar.QueryAdjacentEdge(iEID, iFromEID, bBackwards, vNULL)
+            For iEdge = 0 To iCount - 1
+                pFStar.QueryAdjacentEdge(iEdge, iEdgeEID, bBackwards, vNULL)
 
-                If hDCFromJunctions.ContainsKey(iFromEID) Then Continue For
+                If hVisitedEdges.ContainsKey(iEdgeEID) Then Continue For
 
-                hDCFromJunctions.Add(iFromEID, 0)
+                hVisitedEdges.Add(iEdgeEID, 0)
 
-                lEdgeList.Add(iFromEID)
+                lEdgeList.Add(iEdgeEID)
 
                 'Find the junctions adjacent to the current edge
-                pFStar.QueryAdjacentJunction(iEID, iToJunction, vNULL)
+                pFStar.QueryAdjacentJunction(iEdge, iToJunction, vNULL)
                 lJunctionList.Add(iToJunction)
                 ' For a junction, QueryIDs returns the feature class ID and object ID, so the list
                 ' holds service point object IDs; premise.service_point_id must hold those IDs.
                 pNetElements.QueryIDs(iToJunction, esriElementType.esriETJunction, _
-                    iLayerToGet, iToEID, iToSubID)
+                    iToFCID, iToOID, iToSubID)
 
-                If iLayerToGet = iSPFCID Then
+                If iToFCID = iSPFCID Then
                     'Build a list of service point IDs for the IN query
                     If strPremNum = "" Then
-                        strPremNum = CStr(iToEID)
+                        strPremNum = CStr(iToOID)
                     Else
-                        strPremNum = strPremNum & ", " & CStr(iToEID)
+                        strPremNum = strPremNum & ", " & CStr(iToOID)
                     End If
                 Else
                     'Push the junctions adjacent to the current edge on to
@@ -675,10 +673,10 @@ Public Class TestForm
                     pStack.Push(iToJunction)
                 End If
 
-            Next iEID
+            Next iEdge
         Loop
 
-        'Check wehether we found anything.
+        'Check whether we found anything.
         iCount = lJunctionList.Count + lEdgeList.Count
         ' Both lists are empty only when the start junction has no adjacent edges.
         If iCount = 0 Then
@@ -713,14 +711,13 @@ Public Class TestForm
             pRow = pPCursor.NextRow
             If pRow Is Nothing Then Exit Do
             vValue = pRow.Value(iPremNumIndex)
-            bCont = IsDBNull(vValue)
             ' Rows with a null premise number are skipped.
-            If bCont Then Continue Do
+            If IsDBNull(vValue) Then Continue Do
             If strPremises = "" Then
                 strPremises = CStr(vValue)
             Else
                 ' One premise number per line in the message box.
-                strPremises = CStr(strPremises & vbCrLf & vValue)
+                strPremises = strPremises & vbCrLf & vValue
             End If
         Loop
         If System.Runtime.InteropServices.Marshal.IsComObject(pPCursor) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pPCursor)
