@@ -1,9 +1,9 @@
 Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Geometry
 
-' J9 layer persistence, J10 WM_USER commands reaching the toolbar's window procedure.
+' Layer persistence, and WM_USER commands reaching the toolbar's window procedure.
 Public Class CommandTests
-    <Fact> Sub J9_ReloadedLayerHoldsSavedLayout_EmptyStreamKeepsIt()
+    <Fact> Sub ReloadedLayerHoldsSavedLayout_EmptyStreamKeepsIt()
         Harness.Run(Sub(h)
                         Dim first = h.Host.CustomLayer
                         h.Host.SaveDocument()
@@ -30,7 +30,7 @@ Public Class CommandTests
         End Sub
     End Class
 
-    <Fact> Sub J10_WmUserCommandsRunTheJobs()
+    <Fact> Sub WmUserCommandsRunTheJobs()
         Harness.Run(Sub(h)
                         Dim f As New CommandForm
                         f.SetScreenDisplay(h.Host.ScreenDisplay)

@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports ESRI.ArcGIS.Geometry
 
-' J4 add point, J5 add line: TestForm's own capture and store code, read back from the geodatabase file.
+' Add point and add line: TestForm's own capture and store code, read back from the geodatabase file.
 Public Class EditTests
     Private Shared Sub Answer(h As Harness, type As String, comment As String, ok As Boolean)
         h.EditAnswer = Sub(f)
@@ -40,7 +40,7 @@ Public Class EditTests
         Assert.InRange(CDate(row("source_date")), Now.AddMinutes(-1), Now)
     End Sub
 
-    <Fact> Sub J4_AddPointStoresFeatureWithAttributes()
+    <Fact> Sub AddPointStoresFeatureWithAttributes()
         Harness.Run(Sub(h)
                         Answer(h, "Valve", "12 Main St", True)
                         Digitise(h, Harness.OpenForm(Of TestLayer.TestForm)().btnAddPoint, -86.78, 36.155)
@@ -50,7 +50,7 @@ Public Class EditTests
                     End Sub)
     End Sub
 
-    <Fact> Sub J5_AddLineStoresClickedVerticesUpToDoubleClick()
+    <Fact> Sub AddLineStoresClickedVerticesUpToDoubleClick()
         Harness.Run(Sub(h)
                         Answer(h, "Valve", "main break", True)
                         Digitise(h, Harness.OpenForm(Of TestLayer.TestForm)().btnAddLine, -86.785, 36.152, -86.78, 36.158, -86.775, 36.16)
@@ -60,7 +60,7 @@ Public Class EditTests
                     End Sub)
     End Sub
 
-    <Fact> Sub J4_CancelOrNoTypeStoresNothing()
+    <Fact> Sub CancelOrNoTypeStoresNothing()
         Harness.Run(Sub(h)
                         Dim tf = Harness.OpenForm(Of TestLayer.TestForm)()
                         Answer(h, "Valve", "x", False)

@@ -1,6 +1,6 @@
 Imports ESRI.ArcGIS.Geometry
 
-' J7: GPS display through the toolbar's GPSForm.
+' GPS display through the toolbar's GPSForm.
 Public Class GpsTests
     Private Shared Function Gps() As TestLayer.GPSForm
         Harness.OpenForm(Of TestLayer.TestForm)().btnGPS.PerformClick()
@@ -17,7 +17,7 @@ Public Class GpsTests
         End Using
     End Function
 
-    <Fact> Sub J7_StartReplaysPositionsAndDot_StopResets()
+    <Fact> Sub StartReplaysPositionsAndDot_StopResets()
         Harness.Run(Sub(h)
                         Dim g = Gps()
                         g.Location = New Drawing.Point(0, 700)
@@ -42,7 +42,7 @@ Public Class GpsTests
                     End Sub)
     End Sub
 
-    <Fact> Sub J7_PanToPointFollowsThePositionOutOfView()
+    <Fact> Sub PanToPointFollowsThePositionOutOfView()
         Harness.Run(Sub(h)
                         Dim g = Gps()
                         g.chkPan.Checked = True
@@ -58,7 +58,7 @@ Public Class GpsTests
                     End Sub)
     End Sub
 
-    <Fact> Sub J7_StartWithoutGpsSimSaysError()
+    <Fact> Sub StartWithoutGpsSimSaysError()
         Harness.Run(Sub(h)
                         Gps().btnStart.PerformClick()
                         Assert.Equal({"Error initializing GPS feed."}, h.Messages)

@@ -1,12 +1,12 @@
 Imports ESRI.ArcGIS.Carto
 
-' J1 start, J2 show/hide, J9 persistence, J10 commands from the "Test Application" window.
+' The start, and showing and hiding the layer.
 Public Class HostTests
     Private Shared Function Names(list As CheckedListBox) As String()
         Return list.Items.Cast(Of Object).Select(Function(o) list.GetItemText(o)).ToArray()
     End Function
 
-    <Fact> Sub J1_StartShowsMapLayersAndEnabledToolbar()
+    <Fact> Sub StartShowsMapLayersAndEnabledToolbar()
         Harness.Run(Sub(h)
                         Dim tf = Harness.OpenForm(Of TestLayer.TestForm)()
                         Assert.True(tf.Visible)
@@ -20,7 +20,7 @@ Public Class HostTests
                     End Sub)
     End Sub
 
-    <Fact> Sub J2_UntickHidesToolbarAndChildren_TickShowsOrRecreates()
+    <Fact> Sub UntickHidesToolbarAndChildren_TickShowsOrRecreates()
         Harness.Run(Sub(h)
                         Dim list = h.Host.LayerList
                         Dim tf = Harness.OpenForm(Of TestLayer.TestForm)()

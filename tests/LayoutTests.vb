@@ -1,6 +1,6 @@
 Imports ESRI.ArcGIS.Carto
 
-' J8: custom layout through the toolbar's PlotForm, without and with the as-built template.
+' Custom layout through the toolbar's PlotForm, without and with the as-built template.
 Public Class LayoutTests
     Friend Shared Function Elements(h As Harness) As List(Of IElement)
         Dim gc As IGraphicsContainer = h.Host.PageLayout, l As New List(Of IElement)
@@ -27,7 +27,7 @@ Public Class LayoutTests
         pf.btnOK.PerformClick()
     End Sub
 
-    <Fact> Sub J8_LayoutFillsTextsScaleAndFiltersParcel()
+    <Fact> Sub LayoutFillsTextsScaleAndFiltersParcel()
         Harness.Run(Sub(h)
                         Plot(False, "Park survey", "T-17", "0042")
                         Assert.Equal({"Text1=Park survey", "Text2=T-17", "Text3=0042", "current_scale=1:" & CInt(h.Host.Map.MapScale)}, Texts(h))
@@ -38,7 +38,7 @@ Public Class LayoutTests
                     End Sub)
     End Sub
 
-    <Fact> Sub J8_TemplateBringsPageAndElementsBoundToTheMap()
+    <Fact> Sub TemplateBringsPageAndElementsBoundToTheMap()
         Harness.Run(Sub(h)
                         Plot(True, "Park survey", "T-17", "0042")
                         Dim w, ht As Double

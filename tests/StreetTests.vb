@@ -1,6 +1,6 @@
 Imports ESRI.ArcGIS.Geometry
 
-' J3: locate street intersection through the StreetForm that the toolbar opens.
+' Locate street intersection through the StreetForm that the toolbar opens.
 Public Class StreetTests
     Private Shared Function Centre(h As Harness) As Double()
         Dim e As IEnvelope = h.Host.ScreenDisplay.DisplayTransformation.VisibleBounds
@@ -12,7 +12,7 @@ Public Class StreetTests
         Return Harness.OpenForm(Of TestLayer.StreetForm)()
     End Function
 
-    <Fact> Sub J3_SubmitAndNextFindEachCrossing_PanWhenOutside()
+    <Fact> Sub SubmitAndNextFindEachCrossing_PanWhenOutside()
         Harness.Run(Sub(h)
                         Dim sf = Street()
                         Dim first = Centre(h)
@@ -30,7 +30,7 @@ Public Class StreetTests
                     End Sub)
     End Sub
 
-    <Fact> Sub J3_MandatoryNoMatchWildcardAndQuotedName()
+    <Fact> Sub MandatoryNoMatchWildcardAndQuotedName()
         Harness.Run(Sub(h)
                         Dim sf = Street()
                         ' The view is moved away first, so a crossing found is panned to and the centre tells where.

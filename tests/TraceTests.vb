@@ -1,10 +1,10 @@
-' J6: network trace through the toolbar's button.
+' Network trace through the toolbar's button.
 Public Class TraceTests
     Private Shared Function Layer(h As Harness) As TestLayer.ITestLayer
         Return CType(h.Host.CustomLayer, TestLayer.ITestLayer)
     End Function
 
-    <Fact> Sub J6_TraceListsPremisesDrawsResults_SecondPressClears()
+    <Fact> Sub TraceListsPremisesDrawsResults_SecondPressClears()
         Harness.Run(Sub(h)
                         Dim tf = Harness.OpenForm(Of TestLayer.TestForm)()
                         tf.btnNetworkTrace.PerformClick()
@@ -20,7 +20,7 @@ Public Class TraceTests
                     End Sub)
     End Sub
 
-    <Fact> Sub J6_NoPremisesNoServicePointsNoTrace()
+    <Fact> Sub NoPremisesNoServicePointsNoTrace()
         For Each c In {({"premise", "OBJECTID > 0", "No premises found."}), ({"distribution_line", "OBJECTID <> 3", "No service points found."}), ({"distribution_line", "OBJECTID > 0", "No trace results."})}
             Harness.Run(Sub(h)
                             Harness.OpenForm(Of TestLayer.TestForm)().btnNetworkTrace.PerformClick()
