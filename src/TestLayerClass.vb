@@ -229,15 +229,15 @@ Public Class TestLayerClass
     ''' A failed read keeps the current page layout instead of clearing it.
     ''' </summary>
     Overloads Sub Load(ByVal Stream As ESRI.ArcGIS.esriSystem.IVariantStream) Implements ESRI.ArcGIS.esriSystem.IPersistVariant.Load
-        Dim lLoad As Boolean = True
-        Dim pTest As IPageLayout = Nothing
+        Dim bLoad As Boolean = True
+        Dim pPageLayout As IPageLayout = Nothing
         Try
-            pTest = Stream.Read
+            pPageLayout = Stream.Read
         Catch ex As System.Exception
-            lLoad = False
+            bLoad = False
         End Try
-        If lLoad = True Then
-            m_pPageLayout = pTest
+        If bLoad = True Then
+            m_pPageLayout = pPageLayout
         End If
         ' Must release the stream object
         If System.Runtime.InteropServices.Marshal.IsComObject(Stream) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(Stream)
